@@ -10,7 +10,6 @@ Public Class TestPlugIn
 
     <PlugInCommand(Name:="Edit", Path:="\Tools\\Edit\", Icon:="edit")>
     Public Shared Sub Edit(Target As Form)
-        Target.Text = "Edit"
     End Sub
 
     <PlugInCommand(Name:="Find", Path:="Tools")>
