@@ -41,18 +41,18 @@ Public Class PlugInEntry
                        Where attributes.Count = 1
                        Select New KeyValuePair(Of PlugInEntry, Reflection.TypeInfo)(attributes(0), [Module])
         ' Only the first type marked with PlugInEntry is used. If no type is marked, First throws.
-        Dim VModule = TypeList.First
+        Dim PlugInModule = TypeList.First
 
         ' Only public methods are scanned. Sorting by path text sets the order in which submenus
         ' are first created.
-        Dim CommandList = From Method As Reflection.MethodInfo In VModule.Value.GetMethods
+        Dim CommandList = From Method As Reflection.MethodInfo In PlugInModule.Value.GetMethods
                           Let attributes = Method.GetCustomAttributes(Type_PlugInCommand, False)
                           Where attributes.Count = 1
                           Let Command = DirectCast(attributes(0), PlugInCommand).Initialize(Method)
                           Select Command Order By Command.Path Descending
         ' The first public method marked with Icon loads every image. It receives the icon name,
         ' and its result is stored in Image.
-        Dim IconMethods = From Method As Reflection.MethodInfo In VModule.Value.GetMethods
+        Dim IconMethods = From Method As Reflection.MethodInfo In PlugInModule.Value.GetMethods
                           Where 1 = Method.GetCustomAttributes(Type_Icon, False).Count
                           Select Method
         Dim IconMethod As Reflection.MethodInfo = Nothing
@@ -61,9 +61,9 @@ Public Class PlugInEntry
         End If
 
         Dim HostMenu As New ToolStripMenuItem
-        HostMenu.Text = VModule.Key.Name
+        HostMenu.Text = PlugInModule.Key.Name
         If Not IconMethod Is Nothing Then
-            HostMenu.Image = Invoke(New Object() {VModule.Key.Icon}, IconMethod)
+            HostMenu.Image = Invoke(New Object() {PlugInModule.Key.Icon}, IconMethod)
         End If
         Menu.Items.Add(HostMenu)
 
@@ -119,19 +119,19 @@ Public Class PlugInEntry
     ''' count. For example, {form} becomes {form, Nothing} for two parameters.
     ''' </summary>
     Public Shared Function Invoke(Parameters As Object(), Method As Reflection.MethodInfo) As Object
-        Dim PN As Integer = Method.GetParameters.Length
-        Dim PInvokes As Object()
-        If Parameters.Length < PN Then
-            ReDim PInvokes(PN - 1)
-            Parameters.CopyTo(PInvokes, 0)
+        Dim ParameterCount As Integer = Method.GetParameters.Length
+        Dim Arguments As Object()
+        If Parameters.Length < ParameterCount Then
+            ReDim Arguments(ParameterCount - 1)
+            Parameters.CopyTo(Arguments, 0)
         Else
-            If Parameters.Length > PN Then
-                ReDim PInvokes(PN - 1)
-                Array.ConstrainedCopy(Parameters, 0, PInvokes, 0, PN)
+            If Parameters.Length > ParameterCount Then
+                ReDim Arguments(ParameterCount - 1)
+                Array.ConstrainedCopy(Parameters, 0, Arguments, 0, ParameterCount)
             Else
-                PInvokes = Parameters
+                Arguments = Parameters
             End If
         End If
-        Return Method.Invoke(Nothing, PInvokes)
+        Return Method.Invoke(Nothing, Arguments)
     End Function
 End Class
