@@ -70,11 +70,11 @@ Public Class PlugInEntry
         Dim Commands As PlugInCommand() = CommandList.ToArray
         ' The form is looked up once and shared by every command of this assembly.
         Dim AppForm = Menu.FindForm
-        For i As Integer = 0 To Commands.Length - 1 Step 1
+        For i As Integer = 0 To Commands.Length - 1
             Dim Command = Commands(i)
             ' Empty segments are dropped, so "\Tools\\Edit\" gives Tools > Edit, and "\" puts the
             ' command directly under HostMenu.
-            Dim CommandMenu = AddCommand(HostMenu, Command.Path.Split("\".ToCharArray).Where(Function(s) Not String.IsNullOrEmpty(s)).Select(Function(s) s).ToArray, Command.Name, 0)
+            Dim CommandMenu = AddCommand(HostMenu, Command.Path.Split("\".ToCharArray).Where(Function(s) Not String.IsNullOrEmpty(s)).ToArray, Command.Name, 0)
             If Not IconMethod Is Nothing Then
                 CommandMenu.Image = Invoke(New Object() {Command.Icon}, IconMethod)
             End If
@@ -102,7 +102,7 @@ Public Class PlugInEntry
             Return AddMenu(Name)
         End If
         Dim SubItems = (From menuItem As ToolStripMenuItem In (From menuItem As Object In MenuRoot.DropDownItems.Cast(Of Object)
-                                                               Select DirectCast(CObj(menuItem), ToolStripMenuItem))
+                                                               Select DirectCast(menuItem, ToolStripMenuItem))
                         Where String.Equals(menuItem.Text, Path(p))
                         Select menuItem).ToArray
         Dim SubItem As ToolStripMenuItem
